@@ -649,7 +649,7 @@ Friend Class CC_Form01
         DocPath = FullFileName.Remove(ix, FileNameLength - ix)
         Using fd As New FolderBrowserDialog
             Try
-                fd.InitialDirectory = DocPath
+                fd.SelectedPath = DocPath
                 fd.Description = "CCTB Select folder for Non Vaulted scanning"
                 ' On cancel FolderToScan stays Nothing. The scan below then fails inside its Try
                 ' and no report is written.

@@ -37,6 +37,15 @@ Partial Public Class MyButton
         AddButtonDefinitionToRibbon()
     End Sub
 
+    Private Sub SetupButtonDefinition()
+
+        ' The client id is the add-in's own GUID, so Inventor knows which add-in owns the command.
+        Dim clientId As String = "{" & GetType(StandardAddInServer).GUID.ToString().ToUpper() & "}"
+        _settingsButton = _inventor.CommandManager.ControlDefinitions.AddButtonDefinition("BelneLor", "id_BelneLor_MainPanel", CommandTypesEnum.kNonShapeEditCmdType, clientId, "Opens the BelneLor panel", "BelneLor")
+        AddHandler _settingsButton.OnExecute, AddressOf MyButton_OnExecute
+
+    End Sub
+
     Private Sub AddButtonDefinitionToRibbon()
 
         ' Ribbon, tab and panel are found by internal name; if a name is absent, the lookup throws

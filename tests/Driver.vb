@@ -1,0 +1,84 @@
+Imports System.Reflection
+
+' Drives the add-in as a user would: through the host's start, the ribbon button and the panel's
+' buttons, answering its dialogs from a timer on the UI thread.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Module Driver
+    ''' <summary>A fresh copy of the sample project in a folder of its own.</summary>
+    Public Function SampleCopy() As String
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "BelneLor-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(folder)
+        For Each file As String In IO.Directory.GetFiles(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs", "Sample"))
+            IO.File.Copy(file, IO.Path.Combine(folder, IO.Path.GetFileName(file)))
+        Next
+        Return folder
+    End Function
+
+    ''' <summary>Starts the add-in as the host does, with the folder's Top.iam active.</summary>
+    Public Function Start(folder As String) As Inventor.Application
+        Return InventorHost.Host.Start(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BelneLor.addin"), IO.Path.Combine(folder, "Top.iam"))
+    End Function
+
+    ''' <summary>Clicks the add-in's ribbon button; the panel it opened, if any.</summary>
+    Friend Function ClickRibbonButton(app As Inventor.Application) As CC_Form01
+        InventorHost.Host.PanelControls(app).Single().ControlDefinition.Execute()
+        Return OpenPanel()
+    End Function
+
+    Friend Function OpenPanel() As CC_Form01
+        Return System.Windows.Forms.Application.OpenForms.OfType(Of CC_Form01)().SingleOrDefault()
+    End Function
+
+    ''' <summary>
+    ''' Runs the click, giving each dialog that is not a message box to the next answer in turn;
+    ''' message boxes are closed and their texts returned. A dialog left unanswered is closed after
+    ''' ten seconds, and its text returned as "unanswered".
+    ''' </summary>
+    Public Function Answering(click As Action, ParamArray answers As Action(Of Form)()) As List(Of String)
+        Dim messages As New List(Of String)
+        Dim handled As New HashSet(Of Form)
+        Dim pending As New Queue(Of Action(Of Form))(answers)
+        Dim ticks As Integer = 0
+        Using timer As New Timer With {.Interval = 100}
+            AddHandler timer.Tick,
+                Sub()
+                    ticks += 1
+                    For Each dialog As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso Not handled.Contains(f)).ToList()
+                        Dim text As FieldInfo = dialog.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                        If text IsNot Nothing Then
+                            handled.Add(dialog)
+                            messages.Add(CStr(text.GetValue(dialog)))
+                            dialog.Close()
+                        ElseIf pending.Count > 0 Then
+                            handled.Add(dialog)
+                            pending.Dequeue()(dialog)
+                        ElseIf ticks > 100 Then
+                            handled.Add(dialog)
+                            messages.Add("unanswered")
+                            dialog.Close()
+                        End If
+                    Next
+                End Sub
+            timer.Start()
+            click()
+        End Using
+        Return messages
+    End Function
+
+    ''' <summary>Types the text into the dialog's text box and presses OK.</summary>
+    Public Function Typing(text As String) As Action(Of Form)
+        Return Sub(dialog)
+                   Controls(dialog).OfType(Of TextBox)().First().Text = text
+                   PressOK(dialog)
+               End Sub
+    End Function
+
+    Public Sub PressOK(dialog As Form)
+        Controls(dialog).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "OK").PerformClick()
+    End Sub
+
+    Public Function Controls(parent As Control) As IEnumerable(Of Control)
+        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Controls(c)))
+    End Function
+End Module
