@@ -20,6 +20,20 @@ Public Module Driver
         Return InventorHost.Host.Start(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BelneLor.addin"), IO.Path.Combine(folder, "Top.iam"))
     End Function
 
+    ''' <summary>The host's print of the open documents, a line each, indented as printed.</summary>
+    Public Function State(app As Inventor.Application) As String()
+        Return InventorHost.Host.Describe(app).Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
+
+    ''' <summary>Sets attributes on the root of a sample file.</summary>
+    Public Sub Mark(file As String, ParamArray attributes As String())
+        Dim xml As XElement = XElement.Load(file)
+        For i As Integer = 0 To attributes.Length - 1 Step 2
+            xml.SetAttributeValue(attributes(i), attributes(i + 1))
+        Next
+        xml.Save(file)
+    End Sub
+
     ''' <summary>Clicks the add-in's ribbon button; the panel it opened, if any.</summary>
     Friend Function ClickRibbonButton(app As Inventor.Application) As CC_Form01
         InventorHost.Host.PanelControls(app).Single().ControlDefinition.Execute()
@@ -52,7 +66,9 @@ Public Module Driver
                             dialog.Close()
                         ElseIf pending.Count > 0 Then
                             handled.Add(dialog)
-                            pending.Dequeue()(dialog)
+                            ' Posted, so that a dialog the answer opens finds the timer free to tick.
+                            Dim answer As Action(Of Form) = pending.Dequeue()
+                            dialog.BeginInvoke(Sub() answer(dialog))
                         ElseIf ticks > 100 Then
                             handled.Add(dialog)
                             messages.Add("unanswered")

@@ -10,3 +10,21 @@ Public Class LoadTests
         panel.Close()
     End Sub
 End Class
+
+Public Class ReleaseTests
+    <Fact>
+    Public Sub ASecondClickBringsBackTheSamePanel()
+        Dim app As Inventor.Application = Start(SampleCopy())
+        Dim panel As CC_Form01 = ClickRibbonButton(app)
+        Assert.Same(panel, ClickRibbonButton(app))
+        panel.Close()
+    End Sub
+
+    <Fact>
+    Public Sub AnotherReleaseIsRefused()
+        Dim app As Inventor.Application = Start(SampleCopy())
+        app.SoftwareVersion.Major = 28
+        Assert.Equal({"Non supported Inventor release"}, Answering(Sub() ClickRibbonButton(app)))
+        Assert.Null(OpenPanel())
+    End Sub
+End Class
