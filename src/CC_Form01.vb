@@ -405,7 +405,7 @@ Friend Class CC_Form01
             If oConstraint.Suppressed Then Continue For
             'Type = kMateConstraintObject or kFlushConstraintObject or kAngleConstraintObject or kInsertConstraintObject or kTangentConstraintObject
             Select Case oConstraint.Type
-                Case 100665856, 100666368, 100665088, 100665600, 100665344
+                Case 100665856, 100666368, 100665088, 100667392, 100665344
                     results.Add(oConstraint)
                 Case Else
             End Select

@@ -193,7 +193,7 @@ Public Class AssemblyDocument
         For Each occurrence As XElement In xml.Elements("occurrence")
             Dim placed As New ComponentOccurrence(definition, occurrence)
             definition.Occurrences.Items.Add(placed)
-            If PlainFile.Flag(occurrence, "Selected") Then SelectSet.Items.Add(placed)
+            If PlainFile.Flag(occurrence, "Selected") Then SelectSet.Select(placed)
         Next
         For Each constraint As XElement In xml.Elements("constraint")
             definition.Constraints.Read(constraint)
@@ -255,6 +255,14 @@ Public Class SelectSet
 
     Public Sub New()
         MyBase.New(New List(Of Object))
+    End Sub
+
+    Public Sub [Select](Entity As Object)
+        Items.Add(Entity)
+    End Sub
+
+    Public Sub Clear()
+        Items.Clear()
     End Sub
 End Class
 
