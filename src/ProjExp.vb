@@ -282,7 +282,7 @@ Public Class ProjExp
                             newdoc.Update2(True)
 
                             newdoc.SaveAs(Na8 & ".pdf", True)
-                            If foldex Then My.Computer.FileSystem.CopyFile(Na8 & ".pdf", pufo & "\pdf\" & Na4 & Na7 & ".pdf", True)
+                            If foldex Then My.Computer.FileSystem.CopyFile(Na8 & ".pdf", pufo & "\PDF\" & Na4 & Na7 & ".pdf", True)
 
                         End If
                     Catch ex As Exception
@@ -304,7 +304,7 @@ Public Class ProjExp
                             newdoc.Update2(True)
                             Try
                                 newdoc.SaveAs(Na8 & ".pdf", True)
-                                If foldex Then My.Computer.FileSystem.CopyFile(Na8 & ".pdf", pufo & "\pdf\" & Na4 & Na7 & ".pdf", True)
+                                If foldex Then My.Computer.FileSystem.CopyFile(Na8 & ".pdf", pufo & "\PDF\" & Na4 & Na7 & ".pdf", True)
                             Catch ex As Exception
                             End Try
                         End If

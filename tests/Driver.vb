@@ -9,10 +9,14 @@ Public Module Driver
     Public Function SampleCopy() As String
         Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "BelneLor-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(folder)
-        For Each file As String In IO.Directory.GetFiles(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs", "Sample"))
+        For Each file As String In IO.Directory.GetFiles(SampleSource())
             IO.File.Copy(file, IO.Path.Combine(folder, IO.Path.GetFileName(file)))
         Next
         Return folder
+    End Function
+
+    Public Function SampleSource() As String
+        Return IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs", "Sample")
     End Function
 
     ''' <summary>Starts the add-in as the host does, with the folder's Top.iam active.</summary>
@@ -51,7 +55,8 @@ Public Module Driver
     ''' </summary>
     Public Function Answering(click As Action, ParamArray answers As Action(Of Form)()) As List(Of String)
         Dim messages As New List(Of String)
-        Dim handled As New HashSet(Of Form)
+        ' Dialogs open already belong to an answer further out.
+        Dim handled As New HashSet(Of Form)(System.Windows.Forms.Application.OpenForms.Cast(Of Form)())
         Dim pending As New Queue(Of Action(Of Form))(answers)
         Dim ticks As Integer = 0
         Using timer As New Timer With {.Interval = 100}
@@ -68,7 +73,13 @@ Public Module Driver
                             handled.Add(dialog)
                             ' Posted, so that a dialog the answer opens finds the timer free to tick.
                             Dim answer As Action(Of Form) = pending.Dequeue()
-                            dialog.BeginInvoke(Sub() answer(dialog))
+                            dialog.BeginInvoke(Sub()
+                                                   Try
+                                                       answer(dialog)
+                                                   Catch ex As Exception
+                                                       messages.Add("answer failed: " & ex.Message)
+                                                   End Try
+                                               End Sub)
                         ElseIf ticks > 100 Then
                             handled.Add(dialog)
                             messages.Add("unanswered")
@@ -82,11 +93,11 @@ Public Module Driver
         Return messages
     End Function
 
-    ''' <summary>Types the text into the dialog's text box and presses OK.</summary>
+    ''' <summary>Types the text into the dialog's text box, or a file dialog's file name, and accepts it.</summary>
     Public Function Typing(text As String) As Action(Of Form)
         Return Sub(dialog)
-                   Controls(dialog).OfType(Of TextBox)().First().Text = text
-                   PressOK(dialog)
+                   Controls(dialog).First(Function(c) TypeOf c Is TextBox OrElse TypeOf c Is ComboBox AndAlso DirectCast(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown).Text = text
+                   dialog.AcceptButton.PerformClick()
                End Sub
     End Function
 
