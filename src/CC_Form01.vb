@@ -694,6 +694,8 @@ Friend Class CC_Form01
 
         Dim ExLen, ix As Integer
 
+        ' Paths are read with backslashes, as Windows gives them; Mono's scan gives slashes.
+        checkfile = checkfile.Replace("/", "\")
         ExLen = checkfile.Length
         ix = checkfile.LastIndexOf("\")
         ' The shared sb field is cleared on each call, so each call starts with an empty buffer.
