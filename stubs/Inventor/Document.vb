@@ -7,18 +7,21 @@
 Public Interface _Document
 End Interface
 
+''' <summary>The open documents in the order they were activated: the last one is active.</summary>
 Public Class Documents
-    Implements IEnumerable(Of Document)
+    Inherits ObjectsEnumerator(Of Document)
 
     Private ReadOnly _loaded As New Dictionary(Of String, Document)(StringComparer.OrdinalIgnoreCase)
-    ''' <summary>The open documents in the order they were activated: the last one is active.</summary>
-    Private ReadOnly _open As New List(Of Document)
+
+    Public Sub New()
+        MyBase.New(New List(Of Document))
+    End Sub
 
     ''' <summary>Opens a document, loading it unless it is loaded already, and makes a visible one active.</summary>
     Public Function Open(FullDocumentName As String, Optional OpenVisible As Boolean = True) As Document
         Dim doc As Document = Load(FullDocumentName)
         If doc Is Nothing Then Throw New IO.FileNotFoundException("File not found", FullDocumentName)
-        If OpenVisible AndAlso Not _open.Contains(doc) Then _open.Add(doc)
+        If OpenVisible AndAlso Not Items.Contains(doc) Then Items.Add(doc)
         Return doc
     End Function
 
@@ -35,28 +38,20 @@ Public Class Documents
 
     Friend ReadOnly Property ActiveDocument As Document
         Get
-            Return _open.LastOrDefault()
+            Return Items.LastOrDefault()
         End Get
     End Property
 
     Friend Sub Activate(doc As Document)
-        _open.Remove(doc)
-        _open.Add(doc)
+        Items.Remove(doc)
+        Items.Add(doc)
     End Sub
 
     ''' <summary>A closed document stays loaded while an open one references it.</summary>
     Friend Sub Close(doc As Document)
-        _open.Remove(doc)
-        If Not _open.Any(Function(d) d.AllReferencedDocuments.Contains(doc)) Then _loaded.Remove(doc.FullFileName)
+        Items.Remove(doc)
+        If Not Items.Any(Function(d) d.AllReferencedDocuments.Contains(doc)) Then _loaded.Remove(doc.FullFileName)
     End Sub
-
-    Public Function GetEnumerator() As IEnumerator(Of Document) Implements IEnumerable(Of Document).GetEnumerator
-        Return _open.ToList().GetEnumerator()
-    End Function
-
-    Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return GetEnumerator()
-    End Function
 End Class
 
 Public Class Document
