@@ -28,8 +28,10 @@ Public Module Host
         Dim folder As String = IO.Path.GetDirectoryName(IO.Path.GetFullPath(manifestPath))
         ' The add-in's own dependencies, such as its resource reader, load from its folder.
         AddHandler AppDomain.CurrentDomain.AssemblyResolve,
-            Function(sender, e) If(IO.File.Exists(IO.Path.Combine(folder, New Reflection.AssemblyName(e.Name).Name & ".dll")),
-                                   Reflection.Assembly.LoadFrom(IO.Path.Combine(folder, New Reflection.AssemblyName(e.Name).Name & ".dll")), Nothing)
+            Function(sender, e)
+                Dim dependency As String = IO.Path.Combine(folder, New Reflection.AssemblyName(e.Name).Name & ".dll")
+                Return If(IO.File.Exists(dependency), Reflection.Assembly.LoadFrom(dependency), Nothing)
+            End Function
         Dim addIn As Reflection.Assembly = Reflection.Assembly.LoadFrom(IO.Path.Combine(folder, manifest.Element("Assembly").Value))
         Dim server As Inventor.ApplicationAddInServer = DirectCast(Activator.CreateInstance(addIn.GetTypes().First(Function(t) t.GUID = classId)), Inventor.ApplicationAddInServer)
         Dim app As New Inventor.Application
