@@ -217,23 +217,23 @@ Friend Class CC_Form01
         Dim result As New List(Of Inventor.Document)
         For iz As Integer = 1 To InvRefDocs.Count
             InvDoc = InvRefDocs(iz)
-            ' And binds tighter than AndAlso, so the TypeOf test guards the whole chain. Factory,
-            ' member and content documents, and any with more than one model state, keep their
-            ' part numbers.
+            ' The TypeOf test guards the whole chain, so each kind's own members are read on its
+            ' definition only. Factory, member and content documents, and any with more than one
+            ' model state, keep their part numbers.
             If TypeOf InvDoc Is Inventor.AssemblyDocument AndAlso
-               InvDoc.ComponentDefinition.IsiAssemblyFactory = False And
-               InvDoc.ComponentDefinition.IsiAssemblyMember = False And
-               InvDoc.ComponentDefinition.IsModelStateFactory = False And
-               InvDoc.ComponentDefinition.IsModelStateMember = False And
+               InvDoc.ComponentDefinition.IsiAssemblyFactory = False AndAlso
+               InvDoc.ComponentDefinition.IsiAssemblyMember = False AndAlso
+               InvDoc.ComponentDefinition.IsModelStateFactory = False AndAlso
+               InvDoc.ComponentDefinition.IsModelStateMember = False AndAlso
                InvDoc.ComponentDefinition.ModelStates.count = 1 Then
                 result.Add(InvDoc)
             End If
             If TypeOf InvDoc Is Inventor.PartDocument AndAlso
-               InvDoc.ComponentDefinition.isContentMember = False And
-               InvDoc.ComponentDefinition.IsiPartFactory = False And
-               InvDoc.ComponentDefinition.IsiPartMember = False And
-               InvDoc.ComponentDefinition.IsModelStateFactory = False And
-               InvDoc.ComponentDefinition.IsModelStateMember = False And
+               InvDoc.ComponentDefinition.isContentMember = False AndAlso
+               InvDoc.ComponentDefinition.IsiPartFactory = False AndAlso
+               InvDoc.ComponentDefinition.IsiPartMember = False AndAlso
+               InvDoc.ComponentDefinition.IsModelStateFactory = False AndAlso
+               InvDoc.ComponentDefinition.IsModelStateMember = False AndAlso
                InvDoc.ComponentDefinition.ModelStates.count = 1 Then
                 result.Add(InvDoc)
             End If

@@ -107,7 +107,8 @@ Public Class Document
     Public ReadOnly Property DrawingSettings As DrawingSettings
     Public ReadOnly Property PropertySets As New PropertySets
     Public ReadOnly Property SelectSet As New SelectSet
-    Public Property ComponentDefinition As ComponentDefinition
+    ''' <summary>Read late-bound, as on Inventor's Document: each kind has members of its own.</summary>
+    Public Property ComponentDefinition As Object
     ''' <summary>The active model state; ModelState.Activate changes it.</summary>
     Public Property ModelStateName As String
     ''' <summary>Set by Update2: the drawing shows the current model.</summary>
@@ -148,7 +149,7 @@ Public Class Document
     End Property
 
     Private Function Occurrences() As IEnumerable(Of ComponentOccurrence)
-        Return If(ComponentDefinition?.Occurrences, Enumerable.Empty(Of ComponentOccurrence)())
+        Return If(TryCast(ComponentDefinition, ComponentDefinition)?.Occurrences, Enumerable.Empty(Of ComponentOccurrence)())
     End Function
 
     ''' <summary>A face of this document, by name; the same name gives the same face.</summary>
@@ -202,7 +203,7 @@ Public Class PartDocument
     ''' <summary>A part whose file names FlatPattern is sheet metal.</summary>
     Friend Sub New(documents As Documents, fullFileName As String, xml As XElement)
         MyBase.New(documents, fullFileName, DocumentTypeEnum.kPartDocumentObject, xml)
-        ComponentDefinition = If(xml.Attribute("FlatPattern") Is Nothing, New ComponentDefinition(Me, xml), New SheetMetalComponentDefinition(Me, xml))
+        ComponentDefinition = If(xml.Attribute("FlatPattern") Is Nothing, New PartComponentDefinition(Me, xml), New SheetMetalComponentDefinition(Me, xml))
     End Sub
 End Class
 

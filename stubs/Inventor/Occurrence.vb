@@ -9,11 +9,6 @@ Public Class ComponentDefinition
         Occurrences = New ComponentOccurrences(Me)
         ModelStates = New ObjectsEnumerator(Of ModelState)(document.ModelStateNames.Select(Function(n) New ModelState(document, n)).ToList())
         BOMStructure = CType([Enum].Parse(GetType(BOMStructureEnum), PlainFile.Attr(xml, "BOMStructure", "kNormalBOMStructure")), BOMStructureEnum)
-        IsiAssemblyFactory = PlainFile.Flag(xml, "IsiAssemblyFactory")
-        IsiAssemblyMember = PlainFile.Flag(xml, "IsiAssemblyMember")
-        IsiPartFactory = PlainFile.Flag(xml, "IsiPartFactory")
-        IsiPartMember = PlainFile.Flag(xml, "IsiPartMember")
-        IsContentMember = PlainFile.Flag(xml, "IsContentMember")
         IsModelStateFactory = PlainFile.Flag(xml, "IsModelStateFactory")
         IsModelStateMember = PlainFile.Flag(xml, "IsModelStateMember")
     End Sub
@@ -23,11 +18,6 @@ Public Class ComponentDefinition
     Public ReadOnly Property Occurrences As ComponentOccurrences
     Public ReadOnly Property ModelStates As ObjectsEnumerator(Of ModelState)
     Public ReadOnly Property BOMStructure As BOMStructureEnum
-    Public ReadOnly Property IsiAssemblyFactory As Boolean
-    Public ReadOnly Property IsiAssemblyMember As Boolean
-    Public ReadOnly Property IsiPartFactory As Boolean
-    Public ReadOnly Property IsiPartMember As Boolean
-    Public ReadOnly Property IsContentMember As Boolean
     Public ReadOnly Property IsModelStateFactory As Boolean
     Public ReadOnly Property IsModelStateMember As Boolean
 End Class
@@ -38,13 +28,33 @@ Public Class AssemblyComponentDefinition
     Friend Sub New(document As Document, xml As XElement)
         MyBase.New(document, xml)
         Constraints = New AssemblyConstraints(Me)
+        IsiAssemblyFactory = PlainFile.Flag(xml, "IsiAssemblyFactory")
+        IsiAssemblyMember = PlainFile.Flag(xml, "IsiAssemblyMember")
     End Sub
 
     Public ReadOnly Property Constraints As AssemblyConstraints
+    Public ReadOnly Property IsiAssemblyFactory As Boolean
+    Public ReadOnly Property IsiAssemblyMember As Boolean
+End Class
+
+''' <summary>A part's: it has no iAssembly members, as an assembly's has no iPart or content ones.</summary>
+Public Class PartComponentDefinition
+    Inherits ComponentDefinition
+
+    Friend Sub New(document As Document, xml As XElement)
+        MyBase.New(document, xml)
+        IsiPartFactory = PlainFile.Flag(xml, "IsiPartFactory")
+        IsiPartMember = PlainFile.Flag(xml, "IsiPartMember")
+        IsContentMember = PlainFile.Flag(xml, "IsContentMember")
+    End Sub
+
+    Public ReadOnly Property IsiPartFactory As Boolean
+    Public ReadOnly Property IsiPartMember As Boolean
+    Public ReadOnly Property IsContentMember As Boolean
 End Class
 
 Public Class SheetMetalComponentDefinition
-    Inherits ComponentDefinition
+    Inherits PartComponentDefinition
 
     ''' <summary>FlatPattern="True" in the part's file gives it a flat pattern.</summary>
     Friend Sub New(document As Document, xml As XElement)
