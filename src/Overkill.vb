@@ -70,7 +70,9 @@ Public Class Overkill
         Dim oAssyDef As ComponentDefinition
         oAssyDef = oDoc.ComponentDefinition
 
-        For Each occurrence As ComponentOccurrence In oAssyDef.Occurrences
+        ' Each walk runs over a list taken first, as a Delete2 in the live collection would move the
+        ' next occurrence into the deleted one's place and the loop past it.
+        For Each occurrence As ComponentOccurrence In oAssyDef.Occurrences.Cast(Of ComponentOccurrence).ToList()
             If occurrence.ReferencedDocumentDescriptor IsNot Nothing Then
                 ' Only missing references that are not suppressed are deleted. Pattern elements
                 ' and substitute occurrences are left, and suppressed occurrences are neither
@@ -96,7 +98,7 @@ Public Class Overkill
     End Sub
     Private Sub Unres_leaf(occurrence As ComponentOccurrence)
         If occurrence.SubOccurrences.Count > 0 Then
-            For Each subOccurrence As ComponentOccurrence In occurrence.SubOccurrences
+            For Each subOccurrence As ComponentOccurrence In occurrence.SubOccurrences.Cast(Of ComponentOccurrence).ToList()
                 If subOccurrence.ReferencedDocumentDescriptor IsNot Nothing Then
                     If subOccurrence.ReferencedDocumentDescriptor.ReferenceMissing = True And subOccurrence.ReferencedDocumentDescriptor.ReferenceSuppressed = False And subOccurrence.IsPatternElement = False And subOccurrence.IsSubstituteOccurrence = False Then
                         Try
@@ -125,7 +127,7 @@ Public Class Overkill
         Dim oAssyDef As ComponentDefinition
         oAssyDef = oDoc.ComponentDefinition
 
-        For Each occurrence As ComponentOccurrence In oAssyDef.Occurrences
+        For Each occurrence As ComponentOccurrence In oAssyDef.Occurrences.Cast(Of ComponentOccurrence).ToList()
             If occurrence.ReferencedDocumentDescriptor IsNot Nothing Then
                 ' Occurrences with missing references are neither deleted nor searched in this
                 ' mode.
@@ -153,7 +155,7 @@ Public Class Overkill
     End Sub
     Private Sub Invis_leaf(occurrence As ComponentOccurrence)
         If occurrence.SubOccurrences.Count > 0 Then
-            For Each subOccurrence As ComponentOccurrence In occurrence.SubOccurrences
+            For Each subOccurrence As ComponentOccurrence In occurrence.SubOccurrences.Cast(Of ComponentOccurrence).ToList()
                 If subOccurrence.ReferencedDocumentDescriptor IsNot Nothing Then
                     If subOccurrence.ReferencedDocumentDescriptor.ReferenceMissing = False And subOccurrence.IsPatternElement = False And subOccurrence.IsSubstituteOccurrence = False Then
                         If subOccurrence.Visible = False Then
@@ -176,7 +178,7 @@ Public Class Overkill
         Dim oAssyDef As ComponentDefinition
         oAssyDef = StandardAddInServer.InvApp.ActiveDocument.ComponentDefinition
 
-        For Each occurrence As ComponentOccurrence In oAssyDef.Occurrences
+        For Each occurrence As ComponentOccurrence In oAssyDef.Occurrences.Cast(Of ComponentOccurrence).ToList()
             If occurrence.ReferencedDocumentDescriptor IsNot Nothing Then
                 ' Only resolved subassemblies that are not pattern elements are candidates. Parts
                 ' are never deleted here.
@@ -213,7 +215,7 @@ Public Class Overkill
         Next
     End Sub
     Private Sub Clean_leaf(occurrence As ComponentOccurrence)
-        For Each subOccurrence As ComponentOccurrence In occurrence.SubOccurrences
+        For Each subOccurrence As ComponentOccurrence In occurrence.SubOccurrences.Cast(Of ComponentOccurrence).ToList()
             If subOccurrence.ReferencedDocumentDescriptor IsNot Nothing Then
                 If subOccurrence.ReferencedDocumentDescriptor.ReferenceMissing = False And subOccurrence.DefinitionDocumentType = DocumentTypeEnum.kAssemblyDocumentObject And subOccurrence.IsPatternElement = False Then
                     If subOccurrence.SubOccurrences.Count = 0 Then

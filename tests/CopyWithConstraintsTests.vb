@@ -20,7 +20,7 @@ Public Class CopyWithConstraintsTests
         Dim frame As Inventor.ComponentOccurrence = top.ComponentDefinition.Occurrences(1)
         Dim refusals As New List(Of String)
         Dim selections As Object()() = {New Object() {}, New Object() {frame, frame}, New Object() {top.ComponentDefinition},
-                                       New Object() {top.ComponentDefinition.Occurrences(6)}, New Object() {frame.SubOccurrences(1)}}
+                                       New Object() {top.ComponentDefinition.Occurrences(7)}, New Object() {frame.SubOccurrences(1)}}
         For Each selection As Object() In selections
             top.SelectSet.Clear()
             For Each selected As Object In selection

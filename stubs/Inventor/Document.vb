@@ -262,15 +262,29 @@ Public Class SelectSet
     End Sub
 End Class
 
-''' <summary>A 1-based collection; For Each runs over a copy, so deleting inside the loop is safe.</summary>
+''' <summary>
+''' A 1-based collection. For Each reads it live, by position, as Inventor's do: when the item just
+''' read is deleted inside the loop, the next one moves into its place and the loop goes past it.
+''' </summary>
 Public Class ObjectsEnumerator(Of T)
     Implements IEnumerable(Of T)
 
+    Private ReadOnly _items As Func(Of List(Of T))
+
     Public Sub New(items As List(Of T))
-        Me.Items = items
+        Me.New(Function() items)
+    End Sub
+
+    ''' <summary>A view whose items are made anew at each read.</summary>
+    Friend Sub New(items As Func(Of List(Of T)))
+        _items = items
     End Sub
 
     Friend ReadOnly Property Items As List(Of T)
+        Get
+            Return _items()
+        End Get
+    End Property
 
     Public ReadOnly Property Count As Integer
         Get
@@ -284,8 +298,12 @@ Public Class ObjectsEnumerator(Of T)
         End Get
     End Property
 
-    Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
-        Return Items.ToList().GetEnumerator()
+    Public Iterator Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
+        Dim position As Integer = 1
+        While position <= Count
+            Yield Item(position)
+            position += 1
+        End While
     End Function
 
     Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator

@@ -260,8 +260,8 @@ Public Class ComponentOccurrence
     ''' <summary>The occurrences of a subassembly's definition, as proxies below this occurrence.</summary>
     Public ReadOnly Property SubOccurrences As ObjectsEnumerator(Of ComponentOccurrence)
         Get
-            Dim subs As IEnumerable(Of ComponentOccurrence) = If(Definition?.Occurrences, Enumerable.Empty(Of ComponentOccurrence)())
-            Return New ObjectsEnumerator(Of ComponentOccurrence)(subs.Select(AddressOf ProxyFor).ToList())
+            Return New ObjectsEnumerator(Of ComponentOccurrence)(
+                Function() If(Definition?.Occurrences, Enumerable.Empty(Of ComponentOccurrence)()).Select(AddressOf ProxyFor).ToList())
         End Get
     End Property
 
