@@ -566,8 +566,8 @@ Friend Class CC_Form01
 
         Dim x As Object = Nothing
         occ.CreateGeometryProxy(test1, x)
-        Dim y As Object = Nothing
-        sideTopNew.CreateGeometryProxy(x, y)
+        Dim y As Object = x
+        If occ IsNot sideTopNew Then sideTopNew.CreateGeometryProxy(x, y)
 
         Return y
 

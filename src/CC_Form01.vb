@@ -598,10 +598,10 @@ Friend Class CC_Form01
             ' This first proxy places the native entity in the context of the chosen occurrence.
             sideOneSourceOcc.CreateGeometryProxy(entityDirectObject, graphicsProxyPath)
 
-            Dim proxyEndReference As Object = Nothing
-            ' The second proxy wraps the first through the new top-level occurrence, so the
-            ' constraint can be added in the top assembly.
-            sideTopNew.CreateGeometryProxy(graphicsProxyPath, proxyEndReference)
+            Dim proxyEndReference As Object = graphicsProxyPath
+            ' A proxy made on a nested occurrence is wrapped through the new top-level occurrence,
+            ' so the constraint can be added in the top assembly; one made on it is there already.
+            If sideOneSourceOcc IsNot sideTopNew Then sideTopNew.CreateGeometryProxy(graphicsProxyPath, proxyEndReference)
 
             newSideOne = proxyEndReference
 

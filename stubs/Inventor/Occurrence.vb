@@ -296,13 +296,14 @@ Public Class ComponentOccurrence
 
     ''' <summary>
     ''' A face of this occurrence's document gives its proxy through this occurrence; a proxy
-    ''' already below this occurrence stands as it is.
+    ''' through an occurrence below this one stands as it is. A proxy through this occurrence is
+    ''' already in the context of the assembly above it, and is refused.
     ''' </summary>
     Public Sub CreateGeometryProxy(Geometry As Object, ByRef Result As Object)
         Dim proxy As FaceProxy = TryCast(Geometry, FaceProxy)
         If proxy Is Nothing Then
             Result = New FaceProxy(DirectCast(Geometry, Face), Me)
-        ElseIf proxy.ContainingOccurrence.Path().Contains(Me) Then
+        ElseIf proxy.ContainingOccurrence IsNot Me AndAlso proxy.ContainingOccurrence.Path().Contains(Me) Then
             Result = proxy
         Else
             Throw New ArgumentException("The geometry is not in the context of " & Name)
