@@ -61,13 +61,16 @@ Public Class ProjExp
         End If
 
         ' Create PDF and STP folders if not exists 
-        Try
-            ' A failure here only shows a warning, and the export carries on.
-            My.Computer.FileSystem.CreateDirectory(PubFolder & "\PDF")
-            My.Computer.FileSystem.CreateDirectory(PubFolder & "\STP")
-        Catch ex As Exception
-            MsgBox("Can't create Export folders")
-        End Try
+        ' None are made when "-" says there is no export folder.
+        If PubFolder <> "-" Then
+            Try
+                ' A failure here only shows a warning, and the export carries on.
+                My.Computer.FileSystem.CreateDirectory(PubFolder & "\PDF")
+                My.Computer.FileSystem.CreateDirectory(PubFolder & "\STP")
+            Catch ex As Exception
+                MsgBox("Can't create Export folders")
+            End Try
+        End If
 
         ActDoc = StandardAddInServer.InvApp.ActiveDocument
 
@@ -194,6 +197,7 @@ Public Class ProjExp
                                 My.Computer.FileSystem.CopyFile(ExpFile & ".stp", PubFolder & "\STP\" & SName & ppn & ".stp", True)
                             End If
                         Catch ex As Exception
+                            MsgBox("Can't export " & ExpFile & ".stp")
                         End Try
                     End If
                     If oDoc.SubType = "{9C464203-9BAE-11D3-8BAD-0060B0CE6BB4}" And CheckBox3.Checked Then
@@ -216,6 +220,7 @@ Public Class ProjExp
                                         My.Computer.FileSystem.CopyFile(ExpFile & ".dxf", PubFolder & "\STP\" & SName & ppn & ".dxf", True)
                                     End If
                                 Catch ex As Exception
+                                    MsgBox("Can't export " & ExpFile & ".dxf")
                                 End Try
                             End If
                         End If
@@ -234,11 +239,12 @@ Public Class ProjExp
                             oDrawDoc.Update2(True)
                             oDrawDoc.SaveAs(ExpFile & ".pdf", True)
                             If CopySTP Then
-                                My.Computer.FileSystem.CopyFile(ExpFile & ".pdf", PubFolder & "\pdf\" & SName & ppn & ".pdf", True)
+                                My.Computer.FileSystem.CopyFile(ExpFile & ".pdf", PubFolder & "\PDF\" & SName & ppn & ".pdf", True)
                             End If
                         End If
 
                     Catch ex As Exception
+                        MsgBox("Can't export " & ExpFile & ".pdf")
                     End Try
                     oDrawDoc.Close(True)
                 ElseIf My.Computer.FileSystem.FileExists(BaseFile & ".dwg") And CheckBox1.Checked Then
@@ -252,13 +258,15 @@ Public Class ProjExp
                             Try
                                 oDrawDoc.SaveAs(ExpFile & ".pdf", True)
                                 If CopySTP Then
-                                    My.Computer.FileSystem.CopyFile(ExpFile & ".pdf", PubFolder & "\pdf\" & SName & ppn & ".pdf", True)
+                                    My.Computer.FileSystem.CopyFile(ExpFile & ".pdf", PubFolder & "\PDF\" & SName & ppn & ".pdf", True)
                                 End If
                             Catch ex As Exception
+                                MsgBox("Can't export " & ExpFile & ".pdf")
                             End Try
                         End If
 
                     Catch ex As Exception
+                        MsgBox("Can't export " & ExpFile & ".pdf")
                     End Try
                     oDrawDoc.Close(True)
                 End If

@@ -227,6 +227,7 @@ Public Class ProjExp
                             pati.SaveAs(Na8 & ".stp", True)
                             If foldex Then My.Computer.FileSystem.CopyFile(Na8 & ".stp", pufo & "\STP\" & Na4 & Na7 & ".stp", True)
                         Catch ex As Exception
+                            MessageBox.Show("Can't export " & Na8 & ".stp", "BelneLor")
                         End Try
                     End If
                     'PartExport
@@ -258,6 +259,7 @@ Public Class ProjExp
                                     ' with the STEP files.
                                     If foldex Then My.Computer.FileSystem.CopyFile(Na8 & ".dxf", pufo & "\STP\" & Na4 & Na7 & ".dxf", True)
                                 Catch ex As Exception
+                                    MessageBox.Show("Can't export " & Na8 & ".dxf", "BelneLor")
                                 End Try
                             End If
 
@@ -286,6 +288,7 @@ Public Class ProjExp
 
                         End If
                     Catch ex As Exception
+                        MessageBox.Show("Can't export " & Na8 & ".pdf", "BelneLor")
                     End Try
 
                     ' Closes without saving, so the update done for the PDF is not written back to
@@ -306,9 +309,11 @@ Public Class ProjExp
                                 newdoc.SaveAs(Na8 & ".pdf", True)
                                 If foldex Then My.Computer.FileSystem.CopyFile(Na8 & ".pdf", pufo & "\PDF\" & Na4 & Na7 & ".pdf", True)
                             Catch ex As Exception
+                                MessageBox.Show("Can't export " & Na8 & ".pdf", "BelneLor")
                             End Try
                         End If
                     Catch ex As Exception
+                        MessageBox.Show("Can't export " & Na8 & ".pdf", "BelneLor")
                     End Try
 
                     newdoc.Close(True)

@@ -123,6 +123,7 @@ Public Class SettingsManager
             ' ReadAllLines detects.
             File.WriteAllText(IniPath, ini.ToString(), Encoding.UTF8)
         Catch ex As Exception
+            MsgBox("Can't write settings")
         End Try
     End Sub
 
