@@ -318,8 +318,8 @@ Friend Class CC_Form01
         Dim bFlexible As Boolean = False
         If origOcc.DefinitionDocumentType = DocumentTypeEnum.kAssemblyDocumentObject Then
             bFlexible = origOcc.Flexible
-            ' Flexible is switched off on the source while copying. It is restored only on the
-            ' success path below.
+            ' Flexible is switched off on the source while copying. It is restored after the
+            ' copies, or after a failure.
             origOcc.Flexible = False
         End If
 
@@ -348,6 +348,7 @@ Friend Class CC_Form01
 
                 ' Copy the external constraints onto the new occurrence
                 CopyConstraintsForOccurrence(oAsmCompDef, origOcc, oNewOcc, externalConstraints)
+                If origOcc.DefinitionDocumentType = DocumentTypeEnum.kAssemblyDocumentObject Then oNewOcc.Flexible = bFlexible
             Next
 
             ' Restore flexibility on original
@@ -363,6 +364,12 @@ Friend Class CC_Form01
             If trans IsNot Nothing Then
                 Try
                     trans.Abort()
+                Catch
+                End Try
+            End If
+            If origOcc.DefinitionDocumentType = DocumentTypeEnum.kAssemblyDocumentObject Then
+                Try
+                    origOcc.Flexible = bFlexible
                 Catch
                 End Try
             End If

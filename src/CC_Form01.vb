@@ -325,7 +325,7 @@ Friend Class CC_Form01
         Dim sourceOccIsFlexible As Boolean = False
         Dim removeFlexibilityForSourceOcc As Boolean = False
         ' A subassembly source is made rigid while copying, and its original flexibility is put
-        ' back after the copy loop.
+        ' back after the copy loop, or after a failure.
         If oSelOcc.DefinitionDocumentType = Inventor.DocumentTypeEnum.kAssemblyDocumentObject Then
             sourceOccIsFlexible = oSelOcc.Flexible
             removeFlexibilityForSourceOcc = True
@@ -388,6 +388,12 @@ Friend Class CC_Form01
             If trans IsNot Nothing Then
                 Try
                     trans.Abort()
+                Catch
+                End Try
+            End If
+            If removeFlexibilityForSourceOcc Then
+                Try
+                    oSelOcc.Flexible = sourceOccIsFlexible
                 Catch
                 End Try
             End If
