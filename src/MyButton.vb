@@ -1,4 +1,3 @@
-Imports System.Runtime.CompilerServices
 Imports Inventor
 
 Partial Public Class MyButton
@@ -6,20 +5,20 @@ Partial Public Class MyButton
     ' MyButton
     '
     ' Purpose:
-    '   Creates and manages the CCTB toolbar buttons inside Inventor.
+    '   Creates and manages the CCTB toolbar button inside Inventor.
     '
     ' Structure:
     '   _inventor              - Reference to the Inventor application
-    '   _settingsButton        - Buttondefinition object for the Settings button
+    '   _panelButton           - Buttondefinition object for the button that opens the panel
     '   _mainForm              - Reference to the main form, ensures only one instance starts
     '   MyButton()             - Startup: setup buttons + add to ribbon
     '   SetupButtonDefinition - Creates the button definition
-    '   AddButtonDefinitionToRibbon - Adds a Settings button to the Assembly tab
+    '   AddButtonDefinitionToRibbon - Adds the button to the Assembly tab
     '   MyButton_OnExecute     - Runs when the button is clicked, shows the main form
     ' -------------------------------------------------------------
 
     Private ReadOnly _inventor As Application
-    Private _settingsButton As ButtonDefinition
+    Private _panelButton As ButtonDefinition
     ''' <summary>
     ''' Shared, so the single-window check holds across all MyButton instances.
     ''' </summary>
@@ -41,8 +40,8 @@ Partial Public Class MyButton
 
         ' The client id is the add-in's own GUID, so Inventor knows which add-in owns the command.
         Dim clientId As String = "{" & GetType(StandardAddInServer).GUID.ToString().ToUpper() & "}"
-        _settingsButton = _inventor.CommandManager.ControlDefinitions.AddButtonDefinition("BelneLor", "id_BelneLor_MainPanel", CommandTypesEnum.kNonShapeEditCmdType, clientId, "Opens the BelneLor panel", "BelneLor")
-        AddHandler _settingsButton.OnExecute, AddressOf MyButton_OnExecute
+        _panelButton = _inventor.CommandManager.ControlDefinitions.AddButtonDefinition("BelneLor", "id_BelneLor_MainPanel", CommandTypesEnum.kNonShapeEditCmdType, clientId, "Opens the BelneLor panel", "BelneLor")
+        AddHandler _panelButton.OnExecute, AddressOf MyButton_OnExecute
 
     End Sub
 
@@ -55,7 +54,7 @@ Partial Public Class MyButton
         Dim assemblymanagePanel As RibbonPanel = assemblymanageTab.RibbonPanels("id_PanelA_AssembleManage")
 
         ' Small icon, with text shown.
-        Dim settingsCtrlDef As CommandControl = assemblymanagePanel.CommandControls.AddButton(_settingsButton, False, True)
+        assemblymanagePanel.CommandControls.AddButton(_panelButton, False, True)
 
     End Sub
 

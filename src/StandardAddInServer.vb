@@ -1,5 +1,4 @@
 Imports System.Runtime.InteropServices
-Imports BelneLor.MyButton
 Imports Inventor
 
 <ComVisible(True)>
@@ -7,7 +6,6 @@ Imports Inventor
 Public Class StandardAddInServer
     Implements ApplicationAddInServer
 
-    Private ReadOnly m_inventorApplication As Application
     ''' <summary>
     ''' Shared so other classes in the add-in can reach the Inventor application; reassigned on
     ''' every Activate.
