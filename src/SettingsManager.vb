@@ -17,8 +17,8 @@ Public Class SettingsManager
     '   Methods           - EnsureSettingsFolder, ReadIni, WriteIni
     ' -------------------------------------------------------------
 
-    Private Const INI_L01 As String = "[PUBLISH_FOLDER]"
-    Private Const INI_L02 As String = "[FLATPATTERN_INI]"
+    Private Const INI_PUBLISH_FOLDER As String = "[PUBLISH_FOLDER]"
+    Private Const INI_FLATPATTERN_INI As String = "[FLATPATTERN_INI]"
 
     ' --- Current values in memory ---
     Private _PubFolder As String
@@ -112,9 +112,9 @@ Public Class SettingsManager
         Dim ini As New StringBuilder(1024)
 
         ini.Clear()
-        ini.AppendLine(INI_L01)
+        ini.AppendLine(INI_PUBLISH_FOLDER)
         ini.AppendLine(publish)
-        ini.AppendLine(INI_L02)
+        ini.AppendLine(INI_FLATPATTERN_INI)
         ini.AppendLine(flatPatternIni)
 
 
