@@ -267,7 +267,7 @@ Friend Class CC_Form01
         Dim oDoc As Inventor.Document = StandardAddInServer.InvApp.ActiveDocument
         cnt = 0
 
-        ' 1. Check top-level assembly document
+        ' Check top-level assembly document
         If TypeOf oDoc IsNot Inventor.AssemblyDocument Then
             MessageBox.Show("Please open a top-level assembly document before running this command.", "BelneLor")
             Exit Sub
@@ -276,7 +276,7 @@ Friend Class CC_Form01
         Dim oAsmDoc As Inventor.AssemblyDocument = DirectCast(oDoc, Inventor.AssemblyDocument)
         Dim oAsmDef As Inventor.AssemblyComponentDefinition = oAsmDoc.ComponentDefinition
 
-        ' 2. Validate selection
+        ' Validate selection
         Dim oselset As Inventor.SelectSet = oAsmDoc.SelectSet
         ' Exactly one selected object is required. Multiple or empty selections stop here.
         If oselset.Count <> 1 Then
@@ -302,9 +302,7 @@ Friend Class CC_Form01
             Exit Sub
         End If
 
-        Dim oTG As Inventor.TransientGeometry = StandardAddInServer.InvApp.TransientGeometry
-
-        ' 4. Ask how many copies to insert
+        ' Ask how many copies to insert
         Dim copyCount As Integer
         If Not Integer.TryParse(
            InputBox("Enter the number of new instances to insert (max 99):", "CCTB Copy instance with constraints", "1"),
@@ -317,7 +315,7 @@ Friend Class CC_Form01
             Exit Sub
         End If
 
-        ' 5. Get source document info
+        ' Get source document info
         Dim sourceDoc As Inventor.Document = DirectCast(oSelOcc.Definition.Document, Inventor.Document)
         Dim sourceModelState As String = sourceDoc.ModelStateName
 
@@ -332,10 +330,10 @@ Friend Class CC_Form01
             oSelOcc.Flexible = False
         End If
 
-        ' 8. Gather existing constraints on the source occurrence that involve assembly components (Parts or SubAssembly)
+        ' Gather existing constraints on the source occurrence that involve assembly components (Parts or SubAssembly)
         Dim constraintsToCopy As List(Of Inventor.AssemblyConstraint) = GetExternalConstraints(oSelOcc)
 
-        ' 9. Begin transaction
+        ' Begin transaction
         Dim trans As Inventor.Transaction = Nothing
         Try
             ' A single transaction covers all copies, so the batch is one undo step. Abort rolls
@@ -345,7 +343,7 @@ Friend Class CC_Form01
             ' Copy the source occurrence for each instance
             For i As Integer = 1 To copyCount
 
-                ' 9a. Place a new occurrence of the same file
+                ' Place a new occurrence of the same file
                 Dim oTransMat As Inventor.Matrix = oSelOcc.Transformation ' copy the transformation matrix from original to avoid TG overhead
                 Dim oNewOcc As Inventor.ComponentOccurrence = oAsmDef.Occurrences.Add(sourceDoc.FullFileName, oTransMat)
 
@@ -360,7 +358,7 @@ Friend Class CC_Form01
                     oNewOcc.ActivePositionalRepresentation = oSelOcc.ActivePositionalRepresentation
                 End If
 
-                ' 9b. Recreate matching constraints between oNewOcc and other components
+                ' Recreate matching constraints between oNewOcc and other components
                 CopyConstraintsForOccurrence(oAsmDef, oSelOcc, oNewOcc, constraintsToCopy)
 
                 Try
@@ -409,9 +407,8 @@ Friend Class CC_Form01
             ' Suppressed constraints are not copied. Types outside the listed five are dropped
             ' silently.
             If oConstraint.Suppressed Then Continue For
-            'Type = kMateConstraintObject or kFlushConstraintObject or kAngleConstraintObject or kInsertConstraintObject or kTangentConstraintObject
             Select Case oConstraint.Type
-                Case 100665856, 100666368, 100665088, 100667392, 100665344
+                Case Inventor.ObjectTypeEnum.kMateConstraintObject, Inventor.ObjectTypeEnum.kFlushConstraintObject, Inventor.ObjectTypeEnum.kAngleConstraintObject, Inventor.ObjectTypeEnum.kTangentConstraintObject, Inventor.ObjectTypeEnum.kInsertConstraintObject
                     results.Add(oConstraint)
                 Case Else
             End Select
@@ -422,18 +419,14 @@ Friend Class CC_Form01
     ' --- Helper: For each matching constraint, recreate an equivalent constraint between newOcc and the other component. ---
     Private Sub CopyConstraintsForOccurrence(asmDef As Inventor.AssemblyComponentDefinition, srcOcc As Inventor.ComponentOccurrence, newOcc As Inventor.ComponentOccurrence, srcConstraints As List(Of Inventor.AssemblyConstraint))
 
-        Dim fullPath As String
-        Dim shortPath As List(Of System.Tuple(Of String))
-        Dim fullPathInstance As List(Of Inventor.ComponentOccurrence)
+        Dim shortPath As List(Of String)
 
         For Each srcC As Inventor.AssemblyConstraint In srcConstraints
             Dim occOne As Inventor.ComponentOccurrence = srcC.AffectedOccurrenceOne
             Dim occTwo As Inventor.ComponentOccurrence = srcC.AffectedOccurrenceTwo
 
             Dim srcIsOne As Boolean = False
-            fullPath = ""
-            shortPath = New List(Of System.Tuple(Of String))()
-            fullPathInstance = New List(Of Inventor.ComponentOccurrence)()
+            shortPath = New List(Of String)()
             ' The source side is found by object identity with AffectedOccurrenceOne. Anything
             ' else is treated as side two.
             If occOne Is srcOcc Then
@@ -444,12 +437,7 @@ Friend Class CC_Form01
                 ' Src:1].
                 Dim occ As Inventor.ComponentOccurrence = srcC.EntityOne.ContainingOccurrence
                 Do While Not occ Is Nothing
-                    Try
-                        fullPath = occ.Definition.Document.FullFileName
-                    Catch
-                    End Try
-                    shortPath.Add(Tuple.Create(Of String)(occ.Name))
-                    fullPathInstance.Add(occ)
+                    shortPath.Add(occ.Name)
                     occ = occ.ParentOccurrence
                 Loop
 
@@ -458,12 +446,7 @@ Friend Class CC_Form01
 
                 Dim occ As Inventor.ComponentOccurrence = srcC.EntityTwo.ContainingOccurrence
                 Do While Not occ Is Nothing
-                    Try
-                        fullPath = occ.Definition.Document.FullFileName
-                    Catch
-                    End Try
-                    shortPath.Add(Tuple.Create(Of String)(occ.Name))
-                    fullPathInstance.Add(occ)
+                    shortPath.Add(occ.Name)
                     occ = occ.ParentOccurrence
                 Loop
             End If
@@ -516,13 +499,13 @@ Friend Class CC_Form01
                         End Try
 
                     Case Inventor.ObjectTypeEnum.kTangentConstraintObject
-                        Dim angleC As Inventor.TangentConstraint = TryCast(srcC, Inventor.TangentConstraint)
-                        Dim newEntityOne As Object = MapEntityForConstraintSide(angleC.EntityOne, occOne, sideOneSourceOccurrence, shortPath)
-                        Dim newEntityTwo As Object = MapEntityForConstraintSide(angleC.EntityTwo, occTwo, sideTwoSourceOccurrence, shortPath)
+                        Dim tangentC As Inventor.TangentConstraint = TryCast(srcC, Inventor.TangentConstraint)
+                        Dim newEntityOne As Object = MapEntityForConstraintSide(tangentC.EntityOne, occOne, sideOneSourceOccurrence, shortPath)
+                        Dim newEntityTwo As Object = MapEntityForConstraintSide(tangentC.EntityTwo, occTwo, sideTwoSourceOccurrence, shortPath)
                         If newEntityOne Is Nothing OrElse newEntityTwo Is Nothing Then Continue For
-                        Dim offsetInputString As String = If(angleC.Offset.Expression IsNot Nothing, angleC.Offset.Expression, angleC.Offset.Value = 0)
+                        Dim offsetInputString As String = If(tangentC.Offset.Expression IsNot Nothing, tangentC.Offset.Expression, tangentC.Offset.Value = 0)
                         Try
-                            asmDef.Constraints.AddTangentConstraint(newEntityOne, newEntityTwo, angleC.InsideTangency, offsetInputString)
+                            asmDef.Constraints.AddTangentConstraint(newEntityOne, newEntityTwo, tangentC.InsideTangency, offsetInputString)
                         Catch ex As Exception
                         End Try
                     Case Inventor.ObjectTypeEnum.kInsertConstraintObject
@@ -546,37 +529,37 @@ Friend Class CC_Form01
     Private Function MapEntityForConstraintSide(entity As Object,
                                                 sideTopSrc As Inventor.ComponentOccurrence,
                                                 sideTopNew As Inventor.ComponentOccurrence,
-                                                source_nodes As List(Of Tuple(Of String))) As Object ' for de-cave analysis
+                                                sourcePath As List(Of String)) As Object
 
-        Dim newSideOne As Object
+        Dim mappedEntity As Object
 
         ' A missing entity returns Nothing, which makes the caller skip the constraint.
         If entity Is Nothing Then
-            newSideOne = Nothing
+            mappedEntity = Nothing
         ElseIf sideTopSrc IsNot Nothing AndAlso sideTopNew IsNot Nothing AndAlso sideTopSrc IsNot sideTopNew Then
 
-            ' --- De-cave: create a direct native reference ---
-            ' if side one is not in the top level then we look for a side-one sub only for the reference of the constraint
-            Dim reverse_scope_index As Integer = source_nodes.Count - 2                        ' index in list of strings i.e. step back one
-            Dim top_file_instance As Inventor.Document = StandardAddInServer.InvApp.ActiveDocument
-            Dim nativeInstance As Inventor.ComponentOccurrence
-            Dim newDeCaveComponentOccurrenceList As New List(Of Inventor.ComponentOccurrence)()
+            ' --- Find the new copy's occurrences along the entity's path ---
+            ' if the entity is not in the top level then the new copy's sub-occurrence of the same name is used for the constraint
+            Dim firstTierIndex As Integer = sourcePath.Count - 2                        ' the last name is the top-level occurrence's, so start one below it
+            Dim topDoc As Inventor.Document = StandardAddInServer.InvApp.ActiveDocument
+            Dim matchedOcc As Inventor.ComponentOccurrence
+            Dim matchedOccs As New List(Of Inventor.ComponentOccurrence)()
             Dim componentIndex As Integer
-            For componentIndex = 1 To top_file_instance.ComponentDefinition.occurrences.count
-                nativeInstance = top_file_instance.ComponentDefinition.occurrences.item(componentIndex)
-                If sideTopNew.Name = nativeInstance.Name Then
-                    newDeCaveComponentOccurrenceList.Add(nativeInstance)
+            For componentIndex = 1 To topDoc.ComponentDefinition.occurrences.count
+                matchedOcc = topDoc.ComponentDefinition.occurrences.item(componentIndex)
+                If sideTopNew.Name = matchedOcc.Name Then
+                    matchedOccs.Add(matchedOcc)
                     Exit For
                 End If
             Next
             ' This descends the new copy tier by tier, matching sub-occurrences by name only. If
             ' no name matches at a tier, the walk stays on the previous occurrence.
-            For De_cave_component_tier_index As Integer = reverse_scope_index To 0 Step -1
+            For tierIndex As Integer = firstTierIndex To 0 Step -1
                 Try
-                    For Each subInstance As Inventor.ComponentOccurrence In nativeInstance.SubOccurrences
-                        If source_nodes(De_cave_component_tier_index).Item1 = subInstance.Name Then
-                            nativeInstance = subInstance
-                            newDeCaveComponentOccurrenceList.Add(nativeInstance)
+                    For Each subInstance As Inventor.ComponentOccurrence In matchedOcc.SubOccurrences
+                        If sourcePath(tierIndex) = subInstance.Name Then
+                            matchedOcc = subInstance
+                            matchedOccs.Add(matchedOcc)
                             Exit For
                         End If
                     Next
@@ -586,36 +569,36 @@ Friend Class CC_Form01
             Next
 
             ' --- Produce the proxy reference to the new component ---
-            Dim lastComponentIndex As Integer = newDeCaveComponentOccurrenceList.Count - 1
+            Dim lastComponentIndex As Integer = matchedOccs.Count - 1
             ' The constraint entity is a proxy in the assembly context. NativeObject gives the
             ' entity in its own document so it can be re-proxied through the new occurrences.
-            Dim entityDirectObject As Object = entity.NativeObject        ' we should call native entity directly i.e. follow the origin rootwards, not via a proxy
+            Dim nativeEntity As Object = entity.NativeObject        ' we should call native entity directly i.e. follow the origin rootwards, not via a proxy
 
-            Dim sideOneSourceOcc As Inventor.ComponentOccurrence
+            Dim proxyOcc As Inventor.ComponentOccurrence
             ' An entity that lies directly in the top-level source occurrence is proxied through
             ' the new top-level occurrence. Otherwise the deepest matched sub-occurrence is used.
             If entity.ContainingOccurrence Is sideTopSrc Then
-                sideOneSourceOcc = sideTopNew
+                proxyOcc = sideTopNew
             Else
-                sideOneSourceOcc = newDeCaveComponentOccurrenceList.Item(lastComponentIndex)
+                proxyOcc = matchedOccs.Item(lastComponentIndex)
             End If
 
-            Dim graphicsProxyPath As Object = Nothing
+            Dim entityProxy As Object = Nothing
             ' This first proxy places the native entity in the context of the chosen occurrence.
-            sideOneSourceOcc.CreateGeometryProxy(entityDirectObject, graphicsProxyPath)
+            proxyOcc.CreateGeometryProxy(nativeEntity, entityProxy)
 
-            Dim proxyEndReference As Object = graphicsProxyPath
+            Dim topProxy As Object = entityProxy
             ' A proxy made on a nested occurrence is wrapped through the new top-level occurrence,
             ' so the constraint can be added in the top assembly; one made on it is there already.
-            If sideOneSourceOcc IsNot sideTopNew Then sideTopNew.CreateGeometryProxy(graphicsProxyPath, proxyEndReference)
+            If proxyOcc IsNot sideTopNew Then sideTopNew.CreateGeometryProxy(entityProxy, topProxy)
 
-            newSideOne = proxyEndReference
+            mappedEntity = topProxy
 
         Else
-            newSideOne = entity   ' return the original direct native entity reference
+            mappedEntity = entity   ' return the original direct native entity reference
         End If
 
-        Return newSideOne
+        Return mappedEntity
 
     End Function
 
@@ -690,7 +673,7 @@ Friend Class CC_Form01
             Dim psi As New System.Diagnostics.ProcessStartInfo("notepad.exe", NV_Filename)
             Dim proc As New System.Diagnostics.Process()
             proc.StartInfo = psi
-            Dim b As Boolean = proc.Start()
+            proc.Start()
         Catch
 
         End Try
