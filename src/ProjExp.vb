@@ -47,30 +47,30 @@ Public Class ProjExp
 
         ' Settings are reread on every run so changes made after the dialog opened apply.
         SeMa.ReadIni()
-        Dim pufo As String = SeMa.PubFolder
-        Dim fini As String = SeMa.FPini
+        Dim pubFolder As String = SeMa.PubFolder
+        Dim fpIni As String = SeMa.FPini
 
 
-        Dim foldex As Boolean = True
+        Dim copyToPub As Boolean = True
         ' "-" marks an unset publish folder; unchecking the box shows the user that no copy will
         ' be made.
-        If CheckBox4.Checked = False Or pufo = "-" Then
-            foldex = False
+        If CheckBox4.Checked = False Or pubFolder = "-" Then
+            copyToPub = False
             CheckBox4.Checked = False
         Else
             Try
-                My.Computer.FileSystem.CreateDirectory(pufo & "\PDF")
-                My.Computer.FileSystem.CreateDirectory(pufo & "\STP")
+                My.Computer.FileSystem.CreateDirectory(pubFolder & "\PDF")
+                My.Computer.FileSystem.CreateDirectory(pubFolder & "\STP")
             Catch ex As Exception
                 MessageBox.Show("Can't create publish folders", "BelneLor")
             End Try
         End If
 
-        Dim ferco As Boolean = True
+        Dim fpIniValid As Boolean = True
         ' DXF export is requested but the flat-pattern ini is unusable, so the whole run stops
         ' before anything is written.
-        If CheckBox3.Checked = True And (fini = "-" Or My.Computer.FileSystem.FileExists(fini) = False) Then
-            ferco = False
+        If CheckBox3.Checked = True And (fpIni = "-" Or My.Computer.FileSystem.FileExists(fpIni) = False) Then
+            fpIniValid = False
             CheckBox3.Checked = False
             MessageBox.Show("FlatPattern ini file not set in settings, or found", "BelneLor")
             Return
@@ -124,40 +124,40 @@ Public Class ProjExp
 
         'Welches Dokument enthält flatpattern?
         'Fetch docs containing flatpattern
-        Dim pati As Document
+        Dim exportDoc As Document
         Dim FlatDocs As New List(Of Document)
         ' AllReferencedDocuments is 1-based.
         For i = 1 To refcount
 
-            pati = maindoc.AllReferencedDocuments.Item(i)
+            exportDoc = maindoc.AllReferencedDocuments.Item(i)
 
-            If TypeOf pati Is Inventor.AssemblyDocument Then 'Nur Assemblies
+            If TypeOf exportDoc Is Inventor.AssemblyDocument Then 'Nur Assemblies
 
                 ' Only normal or inseparable BOM items with a single model state that are neither
                 ' factories nor members are exported.
-                If (pati.ComponentDefinition.BOMStructure = BOMStructureEnum.kNormalBOMStructure Or pati.ComponentDefinition.BOMStructure = BOMStructureEnum.kInseparableBOMStructure) And
-                    pati.ComponentDefinition.IsiAssemblyFactory = False And
-                    pati.ComponentDefinition.IsiAssemblyMember = False And
-                    pati.ComponentDefinition.IsModelStateFactory = False And
-                    pati.ComponentDefinition.IsModelStateMember = False And
-                    pati.ComponentDefinition.ModelStates.count = 1 Then
+                If (exportDoc.ComponentDefinition.BOMStructure = BOMStructureEnum.kNormalBOMStructure Or exportDoc.ComponentDefinition.BOMStructure = BOMStructureEnum.kInseparableBOMStructure) And
+                    exportDoc.ComponentDefinition.IsiAssemblyFactory = False And
+                    exportDoc.ComponentDefinition.IsiAssemblyMember = False And
+                    exportDoc.ComponentDefinition.IsModelStateFactory = False And
+                    exportDoc.ComponentDefinition.IsModelStateMember = False And
+                    exportDoc.ComponentDefinition.ModelStates.count = 1 Then
 
-                    FlatDocs.Add(pati)
+                    FlatDocs.Add(exportDoc)
                 End If
 
             End If
 
-            If TypeOf pati Is Inventor.PartDocument Then 'Nur Parts
+            If TypeOf exportDoc Is Inventor.PartDocument Then 'Nur Parts
 
-                If (pati.ComponentDefinition.BOMStructure = BOMStructureEnum.kNormalBOMStructure Or pati.ComponentDefinition.BOMStructure = BOMStructureEnum.kInseparableBOMStructure) And
-                    pati.ComponentDefinition.isContentMember = False And
-                    pati.ComponentDefinition.IsiPartFactory = False And
-                    pati.ComponentDefinition.IsiPartMember = False And
-                    pati.ComponentDefinition.IsModelStateFactory = False And
-                    pati.ComponentDefinition.IsModelStateMember = False And
-                    pati.ComponentDefinition.ModelStates.count = 1 Then
+                If (exportDoc.ComponentDefinition.BOMStructure = BOMStructureEnum.kNormalBOMStructure Or exportDoc.ComponentDefinition.BOMStructure = BOMStructureEnum.kInseparableBOMStructure) And
+                    exportDoc.ComponentDefinition.isContentMember = False And
+                    exportDoc.ComponentDefinition.IsiPartFactory = False And
+                    exportDoc.ComponentDefinition.IsiPartMember = False And
+                    exportDoc.ComponentDefinition.IsModelStateFactory = False And
+                    exportDoc.ComponentDefinition.IsModelStateMember = False And
+                    exportDoc.ComponentDefinition.ModelStates.count = 1 Then
 
-                    FlatDocs.Add(pati)
+                    FlatDocs.Add(exportDoc)
                 End If
 
             End If
@@ -169,97 +169,93 @@ Public Class ProjExp
 
         '=====================================
 
-        Dim limi As Integer = FlatDocs.Count - 1
+        Dim lastIndex As Integer = FlatDocs.Count - 1
 
-        For i = 0 To limi
+        For i = 0 To lastIndex
 
             'Fetch doc
-            pati = FlatDocs(i)
+            exportDoc = FlatDocs(i)
 
             'Namens-Array components for Pub-Export
-            Dim Na1 As String = pati.FullDocumentName
-            Dim Na2 As Integer = Na1.Length
+            Dim fullName As String = exportDoc.FullDocumentName
             ' Strips the last four characters, which assumes a dot plus a three-letter extension,
             ' e.g. "C:\Proj\Bracket.ipt" becomes "C:\Proj\Bracket".
-            Dim Na3 As String = Na1.Remove(Na2 - 4, 4)
+            Dim pathNoExt As String = fullName.Remove(fullName.Length - 4, 4)
 
             ' With no backslash this is -1, and Remove(0, 0) leaves the name whole.
-            Dim k As Integer = Na3.LastIndexOf("\")
-            Dim Na4 As String = Na3.Remove(0, k + 1) 'File without full path
-            Dim Na5 As String = pati.PropertySets.Item("{F29F85E0-4FF9-1068-AB91-08002B27B3D9}").ItemByPropId(9).Value
+            Dim k As Integer = pathNoExt.LastIndexOf("\")
+            Dim fileName As String = pathNoExt.Remove(0, k + 1) 'File without full path
+            Dim revision As String = exportDoc.PropertySets.Item("{F29F85E0-4FF9-1068-AB91-08002B27B3D9}").ItemByPropId(9).Value
 
-            Dim Na6 As Integer = Na5.Length
-            Dim Na7 As String
+            Dim revSuffix As String
             ' Revisions containing any non-digit are used as they are ("A" gives "_A", "1A" gives
             ' "_1A"); purely numeric ones are padded to two digits.
-            If System.Text.RegularExpressions.Regex.IsMatch(Na5, "[^0-9]") Then
-                Na7 = "_" & Na5
+            If System.Text.RegularExpressions.Regex.IsMatch(revision, "[^0-9]") Then
+                revSuffix = "_" & revision
             Else
-                Select Case Na6
+                Select Case revision.Length
                     Case 0
-                        Na7 = "_00"
+                        revSuffix = "_00"
                     Case 1
-                        Na7 = "_0" & Na5
+                        revSuffix = "_0" & revision
                     Case Else
-                        Na7 = "_" & Na5
+                        revSuffix = "_" & revision
                 End Select
             End If
 
             ' Base path for every export of this document, e.g. "C:\Proj\Bracket_03".
-            Dim Na8 As String = Na3 & Na7
+            Dim exportBase As String = pathNoExt & revSuffix
 
 
-            TextBox1.Text = (i + 1).ToString & " / " & (limi + 1).ToString
-            If i <= limi Then
+            TextBox1.Text = (i + 1).ToString & " / " & (lastIndex + 1).ToString
+            If i <= lastIndex Then
                 'Open the next document
-                newdoc = StandardAddInServer.InvApp.Documents.Open(Na1, True)
+                newdoc = StandardAddInServer.InvApp.Documents.Open(fullName, True)
 
                 'Activate the new document.
-                pati.Activate()
+                exportDoc.Activate()
 
                 'Step export if part
-                If (TypeOf pati Is Inventor.PartDocument) Then
+                If (TypeOf exportDoc Is Inventor.PartDocument) Then
 
                     If CheckBox2.Checked = True Then
                         Try 'Get to publish STEP part folder
                             ' The extension selects the translator, and True saves a copy, so the
                             ' document keeps its own file name.
-                            pati.SaveAs(Na8 & ".stp", True)
-                            If foldex Then My.Computer.FileSystem.CopyFile(Na8 & ".stp", pufo & "\STP\" & Na4 & Na7 & ".stp", True)
+                            exportDoc.SaveAs(exportBase & ".stp", True)
+                            If copyToPub Then My.Computer.FileSystem.CopyFile(exportBase & ".stp", pubFolder & "\STP\" & fileName & revSuffix & ".stp", True)
                         Catch ex As Exception
-                            MessageBox.Show("Can't export " & Na8 & ".stp", "BelneLor")
+                            MessageBox.Show("Can't export " & exportBase & ".stp", "BelneLor")
                         End Try
                     End If
                     'PartExport
-                    If (pati.SubType = "{9C464203-9BAE-11D3-8BAD-0060B0CE6BB4}") And CheckBox3.Checked = True Then
+                    If (exportDoc.SubType = "{9C464203-9BAE-11D3-8BAD-0060B0CE6BB4}") And CheckBox3.Checked = True Then
 
-                        Dim bado1 As Inventor.SheetMetalComponentDefinition
-                        Dim bado2 As Inventor.SheetMetalComponentDefinition
+                        Dim sheetMetalDef As Inventor.SheetMetalComponentDefinition
 
-                        bado1 = pati.ComponentDefinition
-                        bado2 = pati.ComponentDefinition
+                        sheetMetalDef = exportDoc.ComponentDefinition
 
-                        If bado1.FlatPattern IsNot Nothing And CBool(pati.FlatPatternSettings.DeferUpdate = False) Then
+                        If sheetMetalDef.FlatPattern IsNot Nothing And exportDoc.FlatPatternSettings.DeferUpdate = False Then
 
                             'Get FP Sketch
-                            Dim FPSk As FlatPattern = bado2.FlatPattern
+                            Dim oFlatPattern As FlatPattern = sheetMetalDef.FlatPattern
 
                             'Export FP
-                            oMedium.FileName = Na8 & ".dxf"
+                            oMedium.FileName = exportBase & ".dxf"
 
                             ' The ini file is only applied when the translator reports save
                             ' options for this flat pattern.
-                            If oAddIn.HasSaveCopyAsOptions(FPSk, oContext, oOptions) And ferco Then
-                                oOptions.Value("Export_Acad_IniFile") = fini
+                            If oAddIn.HasSaveCopyAsOptions(oFlatPattern, oContext, oOptions) And fpIniValid Then
+                                oOptions.Value("Export_Acad_IniFile") = fpIni
                             End If
-                            If My.Computer.FileSystem.FileExists(fini) Then
+                            If My.Computer.FileSystem.FileExists(fpIni) Then
                                 Try
-                                    oAddIn.SaveCopyAs(FPSk, oContext, oOptions, oMedium)
+                                    oAddIn.SaveCopyAs(oFlatPattern, oContext, oOptions, oMedium)
                                     ' Flat-pattern DXFs are copied into the STP subfolder along
                                     ' with the STEP files.
-                                    If foldex Then My.Computer.FileSystem.CopyFile(Na8 & ".dxf", pufo & "\STP\" & Na4 & Na7 & ".dxf", True)
+                                    If copyToPub Then My.Computer.FileSystem.CopyFile(exportBase & ".dxf", pubFolder & "\STP\" & fileName & revSuffix & ".dxf", True)
                                 Catch ex As Exception
-                                    MessageBox.Show("Can't export " & Na8 & ".dxf", "BelneLor")
+                                    MessageBox.Show("Can't export " & exportBase & ".dxf", "BelneLor")
                                 End Try
                             End If
 
@@ -271,49 +267,49 @@ Public Class ProjExp
 
 
                 'if exist in same folder, export pdf
-                If My.Computer.FileSystem.FileExists(Na3 & ".idw") And CheckBox1.Checked Then
+                If My.Computer.FileSystem.FileExists(pathNoExt & ".idw") And CheckBox1.Checked Then
 
-                    newdoc = StandardAddInServer.InvApp.Documents.Open(Na3 & ".idw", True)
+                    newdoc = StandardAddInServer.InvApp.Documents.Open(pathNoExt & ".idw", True)
                     newdoc.Activate()
 
                     Try
-                        If CBool(newdoc.DrawingSettings.DeferUpdates = False) Then
+                        If newdoc.DrawingSettings.DeferUpdates = False Then
 
                             ' The drawing is updated before printing so the PDF reflects the
                             ' current model, continuing past update errors.
                             newdoc.Update2(True)
 
-                            newdoc.SaveAs(Na8 & ".pdf", True)
-                            If foldex Then My.Computer.FileSystem.CopyFile(Na8 & ".pdf", pufo & "\PDF\" & Na4 & Na7 & ".pdf", True)
+                            newdoc.SaveAs(exportBase & ".pdf", True)
+                            If copyToPub Then My.Computer.FileSystem.CopyFile(exportBase & ".pdf", pubFolder & "\PDF\" & fileName & revSuffix & ".pdf", True)
 
                         End If
                     Catch ex As Exception
-                        MessageBox.Show("Can't export " & Na8 & ".pdf", "BelneLor")
+                        MessageBox.Show("Can't export " & exportBase & ".pdf", "BelneLor")
                     End Try
 
                     ' Closes without saving, so the update done for the PDF is not written back to
                     ' the drawing.
                     newdoc.Close(True)
 
-                ElseIf My.Computer.FileSystem.FileExists(Na3 & ".dwg") And CheckBox1.Checked Then
+                ElseIf My.Computer.FileSystem.FileExists(pathNoExt & ".dwg") And CheckBox1.Checked Then
 
-                    newdoc = StandardAddInServer.InvApp.Documents.Open(Na3 & ".dwg", True)
+                    newdoc = StandardAddInServer.InvApp.Documents.Open(pathNoExt & ".dwg", True)
                     newdoc.Activate()
 
                     Try
                         ' DWG files not created by Inventor are skipped.
-                        If CBool(newdoc.DrawingSettings.DeferUpdates = False And newdoc.IsInventorDWG) Then
+                        If newdoc.DrawingSettings.DeferUpdates = False And newdoc.IsInventorDWG Then
 
                             newdoc.Update2(True)
                             Try
-                                newdoc.SaveAs(Na8 & ".pdf", True)
-                                If foldex Then My.Computer.FileSystem.CopyFile(Na8 & ".pdf", pufo & "\PDF\" & Na4 & Na7 & ".pdf", True)
+                                newdoc.SaveAs(exportBase & ".pdf", True)
+                                If copyToPub Then My.Computer.FileSystem.CopyFile(exportBase & ".pdf", pubFolder & "\PDF\" & fileName & revSuffix & ".pdf", True)
                             Catch ex As Exception
-                                MessageBox.Show("Can't export " & Na8 & ".pdf", "BelneLor")
+                                MessageBox.Show("Can't export " & exportBase & ".pdf", "BelneLor")
                             End Try
                         End If
                     Catch ex As Exception
-                        MessageBox.Show("Can't export " & Na8 & ".pdf", "BelneLor")
+                        MessageBox.Show("Can't export " & exportBase & ".pdf", "BelneLor")
                     End Try
 
                     newdoc.Close(True)
@@ -322,7 +318,7 @@ Public Class ProjExp
 
                 ' The last entry is the top-level assembly, so it stays open while every other
                 ' document is closed without saving.
-                If i < limi Then pati.Close(True)
+                If i < lastIndex Then exportDoc.Close(True)
             End If
         Next
 
