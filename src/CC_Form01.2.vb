@@ -310,7 +310,6 @@ Friend Class CC_Form01
         End If
 
         Dim oAsmCompDef As AssemblyComponentDefinition = oDoc.ComponentDefinition
-        Dim oTG As TransientGeometry = oApp.TransientGeometry
 
         ' Determine model state and flexible options for new occurrences
         Dim oRefDoc As Document = origOcc.Definition.Document
@@ -402,8 +401,7 @@ Friend Class CC_Form01
             Dim occOne As ComponentOccurrence = oConstraint.AffectedOccurrenceOne
             Dim occTwo As ComponentOccurrence = oConstraint.AffectedOccurrenceTwo
             Dim bSrcIsOne As Boolean = False
-            Dim source_nodes As New List(Of Tuple(Of String))
-            Dim source_occs As New List(Of ComponentOccurrence)
+            Dim sourcePath As New List(Of String)
 
             ' The constraints come from srcOcc.Constraints, so when the source is not side one it
             ' is taken to be side two.
@@ -413,24 +411,14 @@ Friend Class CC_Form01
                 ' first. MapEntityForConstraintSide rebuilds the same chain inside the copy.
                 Dim nodeOcc As ComponentOccurrence = oConstraint.EntityOne.ContainingOccurrence
                 Do While nodeOcc IsNot Nothing
-                    Try
-                        Dim sNodeFile As String = nodeOcc.Definition.Document.FullFileName
-                    Catch ex As Exception
-                    End Try
-                    source_nodes.Add(Tuple.Create(nodeOcc.Name))
-                    source_occs.Add(nodeOcc)
+                    sourcePath.Add(nodeOcc.Name)
                     nodeOcc = nodeOcc.ParentOccurrence
                 Loop
             Else
                 bSrcIsOne = False
                 Dim nodeOcc As ComponentOccurrence = oConstraint.EntityTwo.ContainingOccurrence
                 Do While nodeOcc IsNot Nothing
-                    Try
-                        Dim sNodeFile As String = nodeOcc.Definition.Document.FullFileName
-                    Catch ex As Exception
-                    End Try
-                    source_nodes.Add(Tuple.Create(nodeOcc.Name))
-                    source_occs.Add(nodeOcc)
+                    sourcePath.Add(nodeOcc.Name)
                     nodeOcc = nodeOcc.ParentOccurrence
                 Loop
             End If
@@ -445,8 +433,8 @@ Friend Class CC_Form01
                 Select Case oConstraint.Type
                     Case ObjectTypeEnum.kMateConstraintObject
                         Dim oMate As MateConstraint = CType(oConstraint, MateConstraint)
-                        Dim entOne As Object = MapEntityForConstraintSide(oMate.EntityOne, occOne, sideOneNew, source_nodes)
-                        Dim entTwo As Object = MapEntityForConstraintSide(oMate.EntityTwo, occTwo, sideTwoNew, source_nodes)
+                        Dim entOne As Object = MapEntityForConstraintSide(oMate.EntityOne, occOne, sideOneNew, sourcePath)
+                        Dim entTwo As Object = MapEntityForConstraintSide(oMate.EntityTwo, occTwo, sideTwoNew, sourcePath)
                         If entOne Is Nothing OrElse entTwo Is Nothing Then
                             Continue For
                         End If
@@ -458,8 +446,8 @@ Friend Class CC_Form01
 
                     Case ObjectTypeEnum.kFlushConstraintObject
                         Dim oFlush As FlushConstraint = CType(oConstraint, FlushConstraint)
-                        Dim entOne As Object = MapEntityForConstraintSide(oFlush.EntityOne, occOne, sideOneNew, source_nodes)
-                        Dim entTwo As Object = MapEntityForConstraintSide(oFlush.EntityTwo, occTwo, sideTwoNew, source_nodes)
+                        Dim entOne As Object = MapEntityForConstraintSide(oFlush.EntityOne, occOne, sideOneNew, sourcePath)
+                        Dim entTwo As Object = MapEntityForConstraintSide(oFlush.EntityTwo, occTwo, sideTwoNew, sourcePath)
                         If entOne Is Nothing OrElse entTwo Is Nothing Then
                             Continue For
                         End If
@@ -468,8 +456,8 @@ Friend Class CC_Form01
 
                     Case ObjectTypeEnum.kAngleConstraintObject
                         Dim oAngle As AngleConstraint = CType(oConstraint, AngleConstraint)
-                        Dim entOne As Object = MapEntityForConstraintSide(oAngle.EntityOne, occOne, sideOneNew, source_nodes)
-                        Dim entTwo As Object = MapEntityForConstraintSide(oAngle.EntityTwo, occTwo, sideTwoNew, source_nodes)
+                        Dim entOne As Object = MapEntityForConstraintSide(oAngle.EntityOne, occOne, sideOneNew, sourcePath)
+                        Dim entTwo As Object = MapEntityForConstraintSide(oAngle.EntityTwo, occTwo, sideTwoNew, sourcePath)
                         If entOne Is Nothing OrElse entTwo Is Nothing Then
                             Continue For
                         End If
@@ -484,8 +472,8 @@ Friend Class CC_Form01
 
                     Case ObjectTypeEnum.kTangentConstraintObject
                         Dim oTangent As TangentConstraint = CType(oConstraint, TangentConstraint)
-                        Dim entOne As Object = MapEntityForConstraintSide(oTangent.EntityOne, occOne, sideOneNew, source_nodes)
-                        Dim entTwo As Object = MapEntityForConstraintSide(oTangent.EntityTwo, occTwo, sideTwoNew, source_nodes)
+                        Dim entOne As Object = MapEntityForConstraintSide(oTangent.EntityOne, occOne, sideOneNew, sourcePath)
+                        Dim entTwo As Object = MapEntityForConstraintSide(oTangent.EntityTwo, occTwo, sideTwoNew, sourcePath)
                         If entOne Is Nothing OrElse entTwo Is Nothing Then
                             Continue For
                         End If
@@ -502,8 +490,8 @@ Friend Class CC_Form01
 
     ' Maps the entity of one constraint side onto the new occurrence.
     ' Entities outside the copied occurrence are returned as they are; otherwise
-    ' geometry proxies are created down the occurrence path given in source_nodes.
-    Private Function MapEntityForConstraintSide(entity As Object, sideTopSrc As ComponentOccurrence, sideTopNew As ComponentOccurrence, source_nodes As List(Of Tuple(Of String))) As Object
+    ' geometry proxies are created down the occurrence path given in sourcePath.
+    Private Function MapEntityForConstraintSide(entity As Object, sideTopSrc As ComponentOccurrence, sideTopNew As ComponentOccurrence, sourcePath As List(Of String)) As Object
 
         ' Only the side where the source occurrence takes part is remapped. The partner side
         ' arrives with the same occurrence in both arguments and its entity is returned unchanged.
@@ -516,36 +504,36 @@ Friend Class CC_Form01
             Return entity
         End If
 
-        ' source_nodes runs from the entity's own occurrence up to the top-level source
+        ' sourcePath runs from the entity's own occurrence up to the top-level source
         ' occurrence, so the last entry is the source itself and is skipped. For a path C in B in
-        ' A, source_nodes is [C, B, A], Count is 3, nodes_cnt is 1, and the loop below visits B
+        ' A, sourcePath is [C, B, A], Count is 3, firstTierIndex is 1, and the loop below visits B
         ' and then C.
-        Dim nodes_cnt As Integer = source_nodes.Count - 2
+        Dim firstTierIndex As Integer = sourcePath.Count - 2
 
-        Dim ipj As Document = StandardAddInServer.InvApp.ActiveDocument
-        Dim groups As Integer = ipj.ComponentDefinition.occurrences.count
+        Dim topDoc As Document = StandardAddInServer.InvApp.ActiveDocument
+        Dim occCount As Integer = topDoc.ComponentDefinition.occurrences.count
 
-        Dim groups_new As New List(Of ComponentOccurrence)
-        Dim groupItem As ComponentOccurrence
+        Dim matchedOccs As New List(Of ComponentOccurrence)
+        Dim matchedOcc As ComponentOccurrence
 
         ' The new top-level occurrence is found again in the active assembly by its name.
-        For i = 1 To groups
-            groupItem = ipj.ComponentDefinition.occurrences.item(i)
-            If sideTopNew.Name = groupItem.Name Then
-                groups_new.Add(groupItem)
+        For i = 1 To occCount
+            matchedOcc = topDoc.ComponentDefinition.occurrences.item(i)
+            If sideTopNew.Name = matchedOcc.Name Then
+                matchedOccs.Add(matchedOcc)
                 Exit For
             End If
         Next
 
         ' Walks down the new copy by occurrence name. This works because the copy references the
         ' same file as the source, so its sub-occurrences carry the same names. A level with no
-        ' match leaves groupItem where it was.
-        For i As Integer = nodes_cnt To 0 Step -1
+        ' match leaves matchedOcc where it was.
+        For i As Integer = firstTierIndex To 0 Step -1
             Try
-                For Each subItem As ComponentOccurrence In groupItem.SubOccurrences
-                    If source_nodes(i).Item1 = subItem.Name Then
-                        groupItem = subItem
-                        groups_new.Add(groupItem)
+                For Each subItem As ComponentOccurrence In matchedOcc.SubOccurrences
+                    If sourcePath(i) = subItem.Name Then
+                        matchedOcc = subItem
+                        matchedOccs.Add(matchedOcc)
                         Exit For
                     End If
                 Next
@@ -553,30 +541,30 @@ Friend Class CC_Form01
             End Try
         Next
 
-        Dim groups_newOne As Integer = groups_new.Count - 1
+        Dim lastComponentIndex As Integer = matchedOccs.Count - 1
 
         ' NativeObject is the entity inside its defining document. It is re-proxied through the
         ' matching occurrence of the new copy.
-        Dim test1 As Object = entity.NativeObject
-        Dim test2 As ComponentOccurrence = entity.ContainingOccurrence
+        Dim nativeEntity As Object = entity.NativeObject
+        Dim containingOcc As ComponentOccurrence = entity.ContainingOccurrence
 
-        Dim occ As ComponentOccurrence
+        Dim proxyOcc As ComponentOccurrence
 
         ' An entity lying directly on the copied top-level occurrence needs no path, so the proxy
         ' is made on the new top occurrence. Nested entities use the deepest occurrence matched in
-        ' groups_new.
-        If test2 Is sideTopSrc Then
-            occ = sideTopNew
+        ' matchedOccs.
+        If containingOcc Is sideTopSrc Then
+            proxyOcc = sideTopNew
         Else
-            occ = groups_new.Item(groups_newOne)
+            proxyOcc = matchedOccs.Item(lastComponentIndex)
         End If
 
-        Dim x As Object = Nothing
-        occ.CreateGeometryProxy(test1, x)
-        Dim y As Object = x
-        If occ IsNot sideTopNew Then sideTopNew.CreateGeometryProxy(x, y)
+        Dim entityProxy As Object = Nothing
+        proxyOcc.CreateGeometryProxy(nativeEntity, entityProxy)
+        Dim topProxy As Object = entityProxy
+        If proxyOcc IsNot sideTopNew Then sideTopNew.CreateGeometryProxy(entityProxy, topProxy)
 
-        Return y
+        Return topProxy
 
     End Function
 

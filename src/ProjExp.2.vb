@@ -201,7 +201,6 @@ Public Class ProjExp
                         End Try
                     End If
                     If oDoc.SubType = "{9C464203-9BAE-11D3-8BAD-0060B0CE6BB4}" And CheckBox3.Checked Then
-                        oSMDef = CType(oDoc.ComponentDefinition, SheetMetalComponentDefinition)
                         oSMDef = oDoc.ComponentDefinition
                         ' Parts with no flat pattern, or whose flat pattern update is deferred,
                         ' get no DXF.
