@@ -185,7 +185,6 @@ Friend Class CC_Form01
         Dim InvTopDoc As Inventor.Document
         Dim InvDoc As Inventor.Document
         Dim InvRefDocs As Inventor.DocumentsEnumerator
-        Dim InvCompDef As Inventor.ComponentDefinition
         Dim FullFileName As String
         Dim FileName As String
         Dim FileNameLength As Integer
@@ -211,7 +210,6 @@ Friend Class CC_Form01
             MessageBox.Show("Non saved document not supported", "BelneLor")
             Exit Sub
         End Try
-        InvCompDef = InvTopDoc.ComponentDefinition
         InvRefDocs = InvTopDoc.AllReferencedDocuments
         cnt = 0
         Dim result As New List(Of Inventor.Document)

@@ -36,7 +36,7 @@ Public Class Settings
         Using fb As OpenFileDialog = New OpenFileDialog()
 
             With fb
-                .InitialDirectory = "c:\\"
+                .InitialDirectory = "c:\"
                 .Filter = "ini files (*.ini)|*.ini"
             End With
 
