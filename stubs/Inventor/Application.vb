@@ -25,7 +25,6 @@ Public Class Application
     Public ReadOnly Property SoftwareVersion As New SoftwareVersion With {.Major = 30}
     Public ReadOnly Property UserInterfaceManager As New UserInterfaceManager
     Public ReadOnly Property CommandManager As New CommandManager
-    Public ReadOnly Property TransientGeometry As New TransientGeometry
     Public ReadOnly Property TransientObjects As New TransientObjects
     Public ReadOnly Property TransactionManager As New TransactionManager
     Public ReadOnly Property ApplicationAddIns As New ApplicationAddIns
@@ -41,10 +40,6 @@ End Class
 
 Public Class SoftwareVersion
     Public Property Major As Integer
-End Class
-
-''' <summary>Creates no geometry: the stand-in keeps none.</summary>
-Public Class TransientGeometry
 End Class
 
 ''' <summary>A placement; the stand-in keeps no geometry, so it only travels from one occurrence to another.</summary>
